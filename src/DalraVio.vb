@@ -394,7 +394,7 @@ Public Class DalraVio
         End While
         ' The range from -3π/2 to -π/2 also points left. It covers negative rotations after the
         ' twist is added.
-        If AttRotRadMod >= -(3 / 2 * Math.PI) AndAlso AttRotRadMod <= 3 / 2 * Math.PI Then
+        If AttRotRadMod > -(3 / 2 * Math.PI) AndAlso AttRotRadMod < 3 / 2 * Math.PI Then
             If AttRotRadMod < -Math.PI / 2 OrElse AttRotRadMod > Math.PI / 2 Then
                 RetVal = True
             End If
