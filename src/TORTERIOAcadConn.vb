@@ -70,13 +70,10 @@ Namespace TORTERIOAcadConn
     Public Class TORTERIOAcadLisp
 
         ''' <summary>
-        ''' Sends a LISP expression to the active drawing of the application; with ResultSymbol
-        ''' given, its value is set to that symbol.
+        ''' Sends a LISP expression to the active drawing of the application.
         ''' </summary>
-        Public Shared Sub LispEval(ByVal AcadApp As Interop.IAcadApplication, ByVal LispExpression As String, ByVal ResultSymbol As String)
-            If ResultSymbol.Length > 0 Then
-                LispExpression = "(setq " & ResultSymbol & " " & LispExpression & ")"
-            End If
+        ''' <param name="Reserved">Not used; the caller passes "".</param>
+        Public Shared Sub LispEval(ByVal AcadApp As Interop.IAcadApplication, ByVal LispExpression As String, ByVal Reserved As String)
             AcadApp.ActiveDocument.SendCommand(LispExpression & vbCr)
         End Sub
 
