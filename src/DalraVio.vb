@@ -167,13 +167,13 @@ Public Class DalraVio
                                     ' Names are compared in upper case on both sides, matching the
                                     ' upper-cased config lines.
                                     If RotTypeArr1.Contains(BlName) Then
-                                        RetVal = TextLesbarNET_Type1(TrAct, BlRef, RotZeroDirectionRad)
+                                        RetVal = TextLesbarNET_Type1(TrAct, BlRef, RotZeroDirectionRad) And RetVal
                                     ElseIf RotTypeArr2.Contains(BlName) Then
-                                        RetVal = TextLesbarNET_Type2(TrAct, BlRef, RotZeroDirectionRad)
+                                        RetVal = TextLesbarNET_Type2(TrAct, BlRef, RotZeroDirectionRad) And RetVal
                                     ElseIf RotTypeArr9.Contains(BlName) Then
                                         'do nothing
                                     Else
-                                        RetVal = TextLesbarNET_Type0(TrAct, BlRef, RotZeroDirectionRad)
+                                        RetVal = TextLesbarNET_Type0(TrAct, BlRef, RotZeroDirectionRad) And RetVal
                                     End If
                                 End If
                             End If
@@ -182,12 +182,12 @@ Public Class DalraVio
                             ' includeTextObjects is set.
                             If includeTextObjects Then
                                 Dim AcTx As DBText = DirectCast(TrAct.GetObject(objID, OpenMode.ForRead), DBText)
-                                RetVal = TextLesbarNET_TEXT(TrAct, AcTx, RotZeroDirectionRad)
+                                RetVal = TextLesbarNET_TEXT(TrAct, AcTx, RotZeroDirectionRad) And RetVal
                             End If
                         Case "MTEXT"
                             If includeTextObjects Then
                                 Dim AcTx As MText = DirectCast(TrAct.GetObject(objID, OpenMode.ForRead), MText)
-                                RetVal = TextLesbarNET_TEXT(TrAct, AcTx, RotZeroDirectionRad)
+                                RetVal = TextLesbarNET_TEXT(TrAct, AcTx, RotZeroDirectionRad) And RetVal
                             End If
                     End Select
                 End If
