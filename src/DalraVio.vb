@@ -32,7 +32,7 @@ Public Class DalraVio
                     Try
                         acLckDoc = WorkDocument.LockDocument
                         acTrans = WorkDocument.Database.TransactionManager.StartTransaction
-                        Dim bt As BlockTable = DirectCast(TORTERIOAcadConn.TORTERIOAcTools.getObjectByObjectID(acTrans, WorkDocument.Database.BlockTableId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead), BlockTable)
+                        Dim bt As BlockTable = DirectCast(TORTERIOAcadConn.TORTERIOAcTools.getObjectByObjectID(acTrans, WorkDocument.Database.BlockTableId, OpenMode.ForRead), BlockTable)
                         For Each objID As ObjectId In bt
                             ' A failure on one block table record skips just that record.
                             Try
@@ -42,7 +42,7 @@ Public Class DalraVio
                                 ' references never get into a list. The same test in TextLesbarNET
                                 ' skips their inserts entirely, so they are not even handled as
                                 ' type 0.
-                                If Not btr.IsLayout AndAlso Not DirectCast(btr, DBObject).IsAProxy AndAlso Not btr.IsAnonymous AndAlso Not btr.IsFromExternalReference AndAlso Not btr.IsFromOverlayReference Then
+                                If Not btr.IsLayout AndAlso Not btr.IsAProxy AndAlso Not btr.IsAnonymous AndAlso Not btr.IsFromExternalReference AndAlso Not btr.IsFromOverlayReference Then
                                     ' The first config line whose pattern matches wins. More
                                     ' specific names must therefore come before wildcard lines in
                                     ' the file.
@@ -162,7 +162,7 @@ Public Class DalraVio
                             ' attributes is never turned.
                             If Not BlRef.AttributeCollection Is Nothing AndAlso BlRef.AttributeCollection.Count > 0 Then
                                 Dim BlTrec As BlockTableRecord = DirectCast(TrAct.GetObject(BlRef.BlockTableRecord, OpenMode.ForRead), BlockTableRecord)
-                                If Not BlTrec.IsLayout AndAlso Not DirectCast(BlTrec, DBObject).IsAProxy AndAlso Not BlTrec.IsAnonymous AndAlso Not BlTrec.IsFromExternalReference AndAlso Not BlTrec.IsFromOverlayReference Then
+                                If Not BlTrec.IsLayout AndAlso Not BlTrec.IsAProxy AndAlso Not BlTrec.IsAnonymous AndAlso Not BlTrec.IsFromExternalReference AndAlso Not BlTrec.IsFromOverlayReference Then
                                     Dim BlName As String = BlTrec.Name.ToUpper
                                     ' Names are compared in upper case on both sides, matching the
                                     ' upper-cased config lines.
