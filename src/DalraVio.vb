@@ -422,8 +422,8 @@ Public Class DalraVio
                     CfgFileContent = My.Computer.FileSystem.ReadAllText(CfgFullFileName, System.Text.Encoding.ASCII)
                     ' Lines are split on CR LF only, so a file with bare LF line ends is read as
                     ' one line.
-                    For Each inputfile As String In Split(CfgFileContent, vbCrLf)
-                        Dim linePart As String = TORTERIOString.TORTERIO_StringPart(inputfile, 0, "'").Trim
+                    For Each CfgLine As String In Split(CfgFileContent, vbCrLf)
+                        Dim linePart As String = TORTERIOString.TORTERIO_StringPart(CfgLine, 0, "'").Trim
                         ' Empty lines and lines starting with ';' are skipped.
                         If linePart.Length > 0 AndAlso Not linePart.StartsWith(";") Then
                             getCfgColl.Add(New BlockItem(linePart))
